@@ -1298,6 +1298,8 @@ Public Class Form1
         End If
 
         Dim j As Integer
+        ' Drops what ReadXml loaded from a damaged file before the defaults are added.
+        Me.RecordTimes.Tables.Clear()
         For j = 1 To 3
             Dim myTable As New DataTable("Level" & j.ToString)
 
