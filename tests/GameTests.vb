@@ -104,8 +104,9 @@ Public Class GameTests
         Do Until Game.Pairs(f).ContainsKey(6)
             Invoke(f, "LoadLevel")
         Loop
-        Dim seven = Game.Pairs(f)(6)(0)
-        Dim other = Game.Pairs(f).First(Function(p) p.Key <> 6).Value(0)
+        Dim pairs = Game.Pairs(f)
+        Dim seven = pairs(6)(0)
+        Dim other = pairs.First(Function(p) p.Key <> 6).Value(0)
 
         Turn(f, other.X, other.Y)
         Turn(f, seven.X, seven.Y)
@@ -177,8 +178,9 @@ Public Class GameTests
             Dim cells As Form1.CellInfo(,) = Field(f, "Cells")
             Assert.Equal(level.Rows, cells.GetLength(0))
             Assert.Equal(level.Cols, cells.GetLength(1))
-            Assert.Equal(level.Rows * level.Cols / 2, Game.Pairs(f).Count)
-            Assert.All(Game.Pairs(f).Values, Sub(p) Assert.Equal(2, p.Count))
+            Dim pairs = Game.Pairs(f)
+            Assert.Equal(level.Rows * level.Cols / 2, pairs.Count)
+            Assert.All(pairs.Values, Sub(p) Assert.Equal(2, p.Count))
         Next
     End Sub
 
