@@ -1000,6 +1000,10 @@ Public Class Form1
         ' A strip of Max_GIFS small pictures for this level, indexed by gif_Index.
         bmp_all = New AnimBMP("SmartPairs.all_mono_" & suffix & ".jpg", Max_GIFS, AnimOrientation.Vertical)
 
+        ' Drops an unsaved record and its pending prompt before the name box is hidden, so losing
+        ' focus saves nothing.
+        NewRecord = False
+        timer_newRecord.Enabled = False
         TextBox1.Enabled = False
         TextBox1.Visible = False
         ' Returns key input to the form after the name box is hidden.
@@ -1011,7 +1015,6 @@ Public Class Form1
         AssignGIFs()
 
         PuzzleSolved = False
-        NewRecord = False
         GameStart = False
         Timer1.Enabled = True
         Timer4.Enabled = True
@@ -1386,10 +1389,11 @@ Public Class Form1
     End Sub
 
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
-        ' Losing focus is what saves the entry. Pressing Enter in TextBox1_KeyDown moves focus to
-        ' the form, so the new record is inserted with the typed name at that moment. IsRecord
-        ' must still hold the index from CheckIfSolved.
-        InsertNewRecord(Me.IsRecord)
+        ' Losing focus after Enter is what saves the entry. TextBox1_KeyDown disables the box and
+        ' moves focus to the form, so the new record is inserted with the typed name at that
+        ' moment. Another window taking focus meanwhile saves nothing. IsRecord must still hold
+        ' the index from CheckIfSolved.
+        If Me.NewRecord And Not Me.TextBox1.Enabled Then InsertNewRecord(Me.IsRecord)
         Me.MustRefreshAll = True
     End Sub
 

@@ -62,6 +62,19 @@ Module Game
     End Sub
 
     ''' <summary>
+    ''' Starts the clock the given seconds ago, then turns every pair.
+    ''' </summary>
+    Sub Solve(ByVal f As Form1, ByVal seconds As Integer)
+        Press(f, Keys.Enter)
+        SetField(f, "TimeStart", Now.AddSeconds(-seconds))
+        Invoke(f, "Timer1_Tick", f, EventArgs.Empty)
+        For Each pair In Pairs(f).Values
+            Turn(f, pair(0).X, pair(0).Y)
+            Turn(f, pair(1).X, pair(1).Y)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The cells of each picture, keyed by the picture's index.
     ''' </summary>
     Function Pairs(ByVal f As Form1) As Dictionary(Of Integer, List(Of Drawing.Point))

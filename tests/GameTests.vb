@@ -135,13 +135,7 @@ Public Class GameTests
         Assert.Equal(1, f.IsNewRecord(TimeSpan.Parse("00:00:24")))
         Assert.Equal(-1, f.IsNewRecord(TimeSpan.Parse("00:00:57")))
 
-        Press(f, Keys.Enter)
-        SetField(f, "TimeStart", Now.AddSeconds(-30))
-        Invoke(f, "Timer1_Tick", f, EventArgs.Empty)
-        For Each pair In Game.Pairs(f).Values
-            Turn(f, pair(0).X, pair(0).Y)
-            Turn(f, pair(1).X, pair(1).Y)
-        Next
+        Solve(f, 30)
         Assert.True(Field(f, "PuzzleSolved"))
         Assert.Equal(3, Field(f, "IsRecord"))
 
@@ -164,6 +158,28 @@ Public Class GameTests
         Press(f, Keys.Enter)
         Assert.False(Field(f, "PuzzleSolved"))
         Assert.Equal(6, Game.Pairs(f).Count)
+    End Sub
+
+    <Fact>
+    Sub ARecordIsSavedOnlyByEnterInTheNameBox()
+        File.Delete(RecordFile)
+        Dim f As Form1 = Start()
+        Solve(f, 30)
+        ' A new deal within the delay drops the name prompt.
+        Press(f, Keys.Enter)
+        Assert.False(CType(Part(f, "timer_newRecord"), Timer).Enabled)
+
+        Solve(f, 30)
+        Invoke(f, "timer_newRecord_Tick", f, EventArgs.Empty)
+        Dim name As TextBox = Part(f, "TextBox1")
+        name.Text = "Ann"
+        ' Another window takes the focus, then another level is picked, while the name is typed.
+        Invoke(f, "TextBox1_LostFocus", name, EventArgs.Empty)
+        Part(f, "mnuLevel2").PerformClick()
+        Invoke(f, "TextBox1_LostFocus", name, EventArgs.Empty)
+        Dim records = Game.Records()
+        Assert.Equal("quararo", records.Tables("Level1").Rows(3)("Name"))
+        Assert.Equal("quararo", records.Tables("Level2").Rows(3)("Name"))
     End Sub
 
     <Fact>
