@@ -394,7 +394,7 @@ Public Class Form1
                     doneAttr = New ImageAttributes
                     doneAttr.SetColorKey(Color.Magenta, Color.Magenta)
                     doneRect = New Rectangle(CInt((Me.ClientSize.Width - bmp_solved.Width) / 2), _
-                                             CInt(doneBox.Y / 2 + (doneSize.Height - bmp_solved.Height)), _
+                                             CInt(doneBox.Y + (doneSize.Height - bmp_solved.Height)), _
                                              CInt(bmp_solved.Width), CInt(bmp_solved.Height))
                     gfx_off.DrawImage(bmp_solved.bmp, doneRect, 0, CInt(bmp_solved.curFrame * bmp_solved.Height), _
                                       CInt(bmp_solved.Width), CInt(bmp_solved.Height), GraphicsUnit.Pixel, doneAttr)
@@ -781,6 +781,7 @@ Public Class Form1
         If ClickCount = 0 Then
             ' Starting a new pair clears the previous second card. A blank sprite with an off-grid
             ' sentinel position takes its place.
+            bmpSprite(1).bmp.Dispose()
             bmpSprite(1) = Nothing
             bmpSprite(1) = New AnimBMP("SmartPairs.blank.GIF", 10, AnimOrientation.Vertical)
             bmpSprite(1).GIFName = "blank"
@@ -788,6 +789,7 @@ Public Class Form1
             bmpSprite(1).Col = 9999
         End If
 
+        bmpSprite(ClickCount).bmp.Dispose()
         bmpSprite(ClickCount) = Nothing
         ' The resource name joins the picture name and the level letter. For example, picture "3"
         ' at Level 2 gives "SmartPairs.3b.jpg".
@@ -1292,7 +1294,7 @@ Public Class Form1
         directory = System.IO.Path.GetDirectoryName([Assembly].GetExecutingAssembly.GetModules()(0).FullyQualifiedName)
         datapath = directory & "\RT.xml"
         If File.Exists(datapath) = True Or f IsNot Nothing Then
-            f.Close()
+            If f IsNot Nothing Then f.Close()
             ' CreateNew fails when the file exists, so any old file is deleted first.
             File.Delete(datapath)
             stream1 = File.Open(datapath, FileMode.CreateNew)
