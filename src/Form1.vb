@@ -633,9 +633,8 @@ Public Class Form1
     Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         RefreshChecked = True
         If PuzzleSolved Then
-            ' 13 is Enter and 53 is the "5" key. These are the only keys that act once the puzzle
-            ' is solved.
-            If e.KeyCode = 13 Or e.KeyCode = 53 Then
+            ' Enter and the "5" key are the only keys that act once the puzzle is solved.
+            If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.D5 Then
                 MustRefreshAll = True
             Else
                 Exit Sub
@@ -1343,7 +1342,7 @@ Public Class Form1
 #Region "TextBox Events"
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
 
-        If e.KeyCode = 13 Then
+        If e.KeyCode = Keys.Enter Then
             Me.TextBox1.Enabled = False
             Me.TextBox1.Visible = False
             Me.Focus()
