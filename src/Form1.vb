@@ -448,14 +448,14 @@ Public Class Form1
 
         txt = ""
         For i = 0 To 9
-            If i Mod 2D = 0 Then
+            If i Mod 2 = 0 Then
                 clr = Color.DarkGreen
             Else
                 clr = Color.DarkBlue
             End If
-            offX = CInt((boxSize.Width - (80 + gfx_off.MeasureString("   :  00:00", fnt).Width)) / 2)
+            offX = CInt((boxSize.Width - (80 + textSize.Width)) / 2)
             ' Leaves 5 pixels of vertical margin: (18 + 10h + 10 - (18 + 10h)) / 2 = 5.
-            offY = CInt((boxSize.Height - (18 + 10 * gfx_off.MeasureString("   :  00:00", fnt).Height)) / 2)
+            offY = CInt((boxSize.Height - (topMargin + lineCount * textSize.Height)) / 2)
             num = i + 1
             txt = num.ToString() & ")  "
             gfx_off.DrawString(txt, fnt, New SolidBrush(clr), offX + boxRect.X, _
@@ -1040,7 +1040,7 @@ Public Class Form1
         Cells.Initialize()
         ReDim Cells(CurLevel.RowMax - 1, CurLevel.ColMax - 1)
 
-        For gifIdx = 0 To 14
+        For gifIdx = 0 To Max_GIFS - 1
             used(gifIdx) = New IndexInfo
             used(gifIdx).Used = False
         Next
