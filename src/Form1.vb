@@ -248,7 +248,6 @@ Public Class Form1
         ' The layers are drawn in order: hidden backs, turned cards, solved covers, highlight,
         ' panels. Each later layer paints over the earlier ones.
         If MustRefreshAll Then
-            pos = New Point(0, 0)
             For i = 0 To CurLevel.RowMax - 1
                 For j = 0 To CurLevel.ColMax - 1
                     If Not Cells(i, j).Solved Then
@@ -283,7 +282,6 @@ Public Class Form1
                     Else
                         offY = 0
                     End If
-                    spritePos = New Point(0, 0)
                     spritePos = GetHighlightPos(bmpSprite(k).Row, bmpSprite(k).Col)
                     spriteRect = New Rectangle(spritePos.X + 1, spritePos.Y + 1, Highlight.Width - 2, Highlight.Height - 2)
                     gfx_off.FillRectangle(New SolidBrush(Color.White), spriteRect)
@@ -322,7 +320,6 @@ Public Class Form1
                     gfx_off.DrawImage(bmp_checked, coverRect, 0, 0, bmp_checked.Width, bmp_checked.Height, GraphicsUnit.Pixel, coverAttr)
                     coverRect = New Rectangle(coverX + 3, coverY + 3, coverW - 6, coverH - 6)
                     gfx_off.FillRectangle(New SolidBrush(Color.White), coverRect)
-                    coverPos = New Point(0, 0)
                     coverPos = GetHighlightPos(SolvedCover(n).row, SolvedCover(n).col)
                     allRect = New Rectangle(CInt(coverPos.X + (Highlight.Width - bmp_all.Width) / 2), _
                                             CInt(coverPos.Y + (Highlight.Height - bmp_all.Height) / 2), _
@@ -541,7 +538,6 @@ Public Class Form1
         UpdateHighlightPos(Me.curRow, Me.curCol)
 
         For i = 1 To Me.SolvedCover.GetUpperBound(0)
-            pos = New Point(0, 0)
             pos = GetHighlightPos(Me.SolvedCover(i).row, Me.SolvedCover(i).col)
             Me.SolvedCover(i).x = pos.X
             Me.SolvedCover(i).y = pos.Y
@@ -807,7 +803,6 @@ Public Class Form1
                 i = SolvedCover.GetUpperBound(0)
                 ' Grows the list by two, one cover for each card of the matched pair.
                 ReDim Preserve SolvedCover(i + 2)
-                pos = New Point(0, 0)
 
                 pos = GetHighlightPos(bmpSprite(0).Row, bmpSprite(0).Col)
                 SolvedCover(i + 1) = New CheckCover
@@ -854,14 +849,12 @@ Public Class Form1
         Return n
     End Function
     Private Function GetHighlightPos(ByVal r As Integer, ByVal c As Integer) As Point
-        Dim highlightpos As Point
         ' Row sets x and column sets y. For example, with 80 by 67 cells, (2, 1) gives (160, 67).
-        highlightpos = New Point(r * Highlight.Width, c * Highlight.Height)
-        Return highlightpos
+        Return New Point(r * Highlight.Width, c * Highlight.Height)
     End Function
     Private Sub UpdateHighlightPos(ByVal r As Integer, ByVal c As Integer)
         Highlight.x = r * Highlight.Width
-        Highlight.y = (c) * Highlight.Height
+        Highlight.y = c * Highlight.Height
     End Sub
     Private Sub GetNewPos(ByVal sender As AnimBMP)
         ' Centers the sprite in the cell given by its Row (x) and Col (y).
@@ -1327,7 +1320,7 @@ Public Class Form1
                 ' Builds "hh:mm:ss" with a 4-second step. Level 1 runs 00:00:20 to 00:00:56, Level
                 ' 2 runs 00:00:23 to 00:00:59, and Level 3 runs 00:01:00 to 00:01:36. This only
                 ' holds while t1 + 36 stays below 100 and t2 is one digit.
-                dr("Time") = "00:0" + t2.ToString + ":" + Format(t1 + i * 4, "00").ToString
+                dr("Time") = "00:0" + t2.ToString + ":" + Format(t1 + i * 4, "00")
                 myTable.Rows.Add(dr)
             Next i
             Me.RecordTimes.Tables.Add(myTable)
