@@ -194,7 +194,7 @@ Public Class Form1
     Private GameStart As Boolean = False
     Private TimeSolved As TimeSpan
     Private NewRecord As Boolean = False
-    Private IsRecord As Integer
+    Private NewRecordIndex As Integer
     Private ShowHighScoreFlag As Boolean = False
     Private ShowLevel As Integer = 1
     Private Matched As Boolean = False
@@ -720,8 +720,8 @@ Public Class Form1
             PuzzleSolved = True
             ' Ranks TimeSolved as last set by Timer1_Tick, so it can trail the final move by up to
             ' one tick. TimeEnd is not used for the ranking.
-            Me.IsRecord = Me.IsNewRecord(Me.TimeSolved)
-            If Me.IsRecord <> -1 Then
+            Me.NewRecordIndex = Me.IsNewRecord(Me.TimeSolved)
+            If Me.NewRecordIndex <> -1 Then
                 Me.NewRecord = True
                 ' The name prompt is delayed by timer_newRecord.
                 Me.timer_newRecord.Enabled = True
@@ -856,10 +856,10 @@ Public Class Form1
         Highlight.x = r * Highlight.Width
         Highlight.y = c * Highlight.Height
     End Sub
-    Private Sub GetNewPos(ByVal sender As AnimBMP)
+    Private Sub GetNewPos(ByVal sprite As AnimBMP)
         ' Centers the sprite in the cell given by its Row (x) and Col (y).
-        sender.x = sender.Row * Highlight.Width + (Highlight.Width - sender.Width) / 2
-        sender.y = sender.Col * Highlight.Height + (Highlight.Height - sender.Height) / 2
+        sprite.x = sprite.Row * Highlight.Width + (Highlight.Width - sprite.Width) / 2
+        sprite.y = sprite.Col * Highlight.Height + (Highlight.Height - sprite.Height) / 2
     End Sub
     Private Sub Level1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLevel1.Click
         Dim ans As MsgBoxResult
@@ -1385,9 +1385,9 @@ Public Class Form1
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
         ' Losing focus after Enter is what saves the entry. TextBox1_KeyDown disables the box and
         ' moves focus to the form, so the new record is inserted with the typed name at that
-        ' moment. Another window taking focus meanwhile saves nothing. IsRecord must still hold
-        ' the index from CheckIfSolved.
-        If Me.NewRecord And Not Me.TextBox1.Enabled Then InsertNewRecord(Me.IsRecord)
+        ' moment. Another window taking focus meanwhile saves nothing. NewRecordIndex must still
+        ' hold the index from CheckIfSolved.
+        If Me.NewRecord And Not Me.TextBox1.Enabled Then InsertNewRecord(Me.NewRecordIndex)
         Me.MustRefreshAll = True
     End Sub
 

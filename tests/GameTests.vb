@@ -137,7 +137,7 @@ Public Class GameTests
 
         Solve(f, 30)
         Assert.True(Field(f, "PuzzleSolved"))
-        Assert.Equal(3, Field(f, "IsRecord"))
+        Assert.Equal(3, Field(f, "NewRecordIndex"))
 
         Invoke(f, "timer_newRecord_Tick", f, EventArgs.Empty)
         Dim name As TextBox = Part(f, "TextBox1")
