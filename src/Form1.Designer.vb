@@ -25,8 +25,6 @@ Partial Class Form1
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
-
-    'Do not modify it using the code editor.
     Private Sub InitializeComponent()
         Me.Timer1 = New System.Windows.Forms.Timer()
         Me.mnuExit = New System.Windows.Forms.MenuItem()
