@@ -491,14 +491,14 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim frmAbout As New About
-        Dim minWinSize As Size
+        Dim maxFullScreen As Size
 
         frmAbout.ShowDialog()
         frmAbout.Dispose()
 
         ' Maximizes before LoadLevel so the buffer and cells size to the full screen.
         Me.WindowState = FormWindowState.Maximized
-        minWinSize = New Size(352, 400)
+        maxFullScreen = New Size(352, 400)
         TextBox1.SelectionLength = 0
         GetRecordTimes()
         GetGIF_Info()
@@ -508,20 +508,20 @@ Public Class Form1
 
         ' A screen larger than 352 by 400 gets a normal window. Form1_Resize then holds it at 200
         ' by 250.
-        If Me.ClientSize.Width > minWinSize.Width Or Me.ClientSize.Height > minWinSize.Height Then
+        If Me.ClientSize.Width > maxFullScreen.Width Or Me.ClientSize.Height > maxFullScreen.Height Then
             Me.WindowState = FormWindowState.Normal
         End If
     End Sub
 
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        Dim minWinSize As Size
+        Dim winSize As Size
         On Error Resume Next
 
         ' Does nothing until the first draw or load sets IsLoaded.
         If Not IsLoaded Then Exit Sub
-        minWinSize = New Size(200, 250)
-        Me.Width = minWinSize.Width
-        Me.Height = minWinSize.Height
+        winSize = New Size(200, 250)
+        Me.Width = winSize.Width
+        Me.Height = winSize.Height
 
         ResizeScreen()
 
